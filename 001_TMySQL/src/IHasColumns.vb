@@ -27,5 +27,6 @@ Public Interface IHasColumns
   Function GetCardinarySet(AColumnName As String) As DataTable
   Property PrefixLength As Integer
   Function GetRowCount() As Integer
+  ReadOnly Property Query As TMyQuery
 
 End Interface

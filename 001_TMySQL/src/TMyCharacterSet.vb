@@ -35,7 +35,7 @@ Public Class TMyCharacterSet
     ''' <summary>
     ''' Lookup by position; an index outside 0 to CollationCount - 1 throws.
     ''' </summary>
-    Default Public ReadOnly Property Collations(ByVal Index As Integer) As TMyCollation
+    Default Public ReadOnly Property Items(ByVal Index As Integer) As TMyCollation
         Get
             Return _List.Item(Index)
         End Get

@@ -217,14 +217,14 @@ Public Class TMyTable
     '''<summary>指定した位置の列を返します．</summary>
     Public ReadOnly Property Columns(ByVal Index As Integer) As TMyTableColumn
         Get
-            Return Me._Columns.Item(Index)
+            Return Me._Columns.Items(Index)
         End Get
     End Property
     ''' <summary>
     ''' This is the same query object the methods use, so anything run through it replaces the
     ''' current result, including what DataTable shows.
     ''' </summary>
-    Protected Friend ReadOnly Property Query As TMyQuery
+    Protected Friend ReadOnly Property Query As TMyQuery Implements IHasColumns.Query
         Get
             Return MyQuery
         End Get
@@ -391,7 +391,7 @@ Public Class TMyTable
     Public Sub CopyData() Implements IHasColumns.CopyData
         ' The shared query's current result is copied as tab-separated text. Windows Forms
         ' clipboard access needs an STA thread.
-        Windows.Forms.Clipboard.SetText(Me.MyQuery.AsString(TMyQuery.TColSeparator.csTab))
+        Windows.Forms.Clipboard.SetText(Me.MyQuery.DataSetText(TMyQuery.TColSeparator.csTab))
     End Sub
     Public Sub RefreshAll() Implements IHasColumns.RefreshAll
         ' RefreshTrigger runs before RefreshDefinition, so it uses the TableSchema and TableName
@@ -405,7 +405,7 @@ Public Class TMyTable
         ' mark.
         Dim w As New System.IO.StreamWriter(AFileName, False, System.Text.Encoding.UTF8)
         Try
-            w.Write(Me.MyQuery.AsString(TMyQuery.TColSeparator.csTab))
+            w.Write(Me.MyQuery.DataSetText(TMyQuery.TColSeparator.csTab))
             w.Flush()
         Finally
             ' Close runs in the Finally so the file is released even when building the text

@@ -124,14 +124,14 @@ Public Class TMyView
     '''<summary>指定した位置の列を返します．</summary>
     Public ReadOnly Property Columns(ByVal Index As Integer) As TMyTableColumn
         Get
-            Return Me._Columns.Item(Index)
+            Return Me._Columns.Items(Index)
         End Get
     End Property
     ''' <summary>
     ''' This is the shared query the methods use, so executing through it replaces the result that
     ''' DataTable shows.
     ''' </summary>
-    Public ReadOnly Property Query As TMyQuery
+    Public ReadOnly Property Query As TMyQuery Implements IHasColumns.Query
         Get
             Return MyQuery
         End Get
@@ -295,7 +295,7 @@ Public Class TMyView
     Public Sub CopyData() Implements IHasColumns.CopyData
         ' The shared query's current result is copied as tab-separated text. This needs an STA
         ' thread.
-        Windows.Forms.Clipboard.SetText(Me.MyQuery.AsString(TMyQuery.TColSeparator.csTab))
+        Windows.Forms.Clipboard.SetText(Me.MyQuery.DataSetText(TMyQuery.TColSeparator.csTab))
     End Sub
     Public Sub RefreshAll() Implements IHasColumns.RefreshAll
         Me.RefreshColumn()
@@ -308,7 +308,7 @@ Public Class TMyView
         ' mark.
         Dim w As New System.IO.StreamWriter(AFileName, False, System.Text.Encoding.UTF8)
         Try
-            w.Write(Me.MyQuery.AsString(TMyQuery.TColSeparator.csTab))
+            w.Write(Me.MyQuery.DataSetText(TMyQuery.TColSeparator.csTab))
             w.Flush()
         Finally
             w.Close()

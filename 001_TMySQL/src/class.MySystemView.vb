@@ -33,6 +33,7 @@ Public Class TMySystemView
     End Function
 
 
+    Friend _Owner As TCustomMyObjects
     Friend Sub New(ByVal AOwner As TCustomMyObjects, ByVal AObjectName As String)
         MyBase.New(AOwner, AObjectName)
 
@@ -210,7 +211,7 @@ Public Class TMySystemView
         End Get
     End Property
 
-    Public ReadOnly Property Query() As TMyQuery
+    Public ReadOnly Property Query() As TMyQuery Implements IHasColumns.Query
         Get
             Return MyQuery
         End Get

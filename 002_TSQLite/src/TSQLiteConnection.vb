@@ -343,7 +343,7 @@ Public Class TSQLiteConnection
                 Try
                     _Conn.Open()
                 Catch ex As Exception
-                    Throw New Exception(ex.Message)
+                    Throw New ESQLiteConnectionException(ex.Message)
                 End Try
             Else
                 _Conn.Close()

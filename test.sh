@@ -1,0 +1,31 @@
+#!/usr/bin/env bash
+# The test command: installs what is missing, starts MariaDB, creates the test account, builds both
+# libraries and runs their xunit tests under Mono. Exits non-zero on any failure.
+set -euo pipefail
+cd "$(dirname "$0")"
+export MONO_IOMAP=all
+missing=""
+for package in mono-complete mariadb-server xvfb xauth libsqlcipher0; do
+  dpkg -s "$package" >/dev/null 2>&1 || missing="$missing $package"
+done
+if [ -n "$missing" ]; then
+  apt-get update -q
+  DEBIAN_FRONTEND=noninteractive apt-get install -y -q $missing
+fi
+mysqladmin ping >/dev/null 2>&1 || service mariadb start
+TMYSQL_USER=${TMYSQL_USER:-tmysql}
+TMYSQL_PASSWORD=${TMYSQL_PASSWORD:-tmysql-pass}
+for host in localhost 127.0.0.1; do
+  mysql -uroot <<SQL
+CREATE USER IF NOT EXISTS '$TMYSQL_USER'@'$host' IDENTIFIED BY '$TMYSQL_PASSWORD';
+GRANT ALL PRIVILEGES ON *.* TO '$TMYSQL_USER'@'$host' WITH GRANT OPTION;
+SQL
+done
+packages=$(dotnet nuget locals global-packages --list | sed 's/^global-packages: *//')
+runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+status=0
+for tests in 001_TMySQL/tests 002_TSQLite/tests; do
+  dotnet build "$tests" -nologo -v q
+  xvfb-run -a mono "$runner" "$tests"/bin/Debug/net48/*.Tests.dll -parallel none || status=1
+done
+exit $status
