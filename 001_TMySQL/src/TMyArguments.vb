@@ -90,10 +90,12 @@ Public Class TMyArguments
     End Property
 
     ''' <summary>
-    ''' Returns the first parameter with exactly this name, or Nothing.
+    ''' Returns the parameter at this position for an Integer, else the first parameter with
+    ''' exactly this name, or Nothing.
     ''' </summary>
-    Default Public ReadOnly Property ItemByName(ByVal AName As String) As TMyArgument
+    Default Public ReadOnly Property ItemByName(ByVal AName As Object) As TMyArgument
         Get
+            If TypeOf AName Is Integer Then Return Items(AName)
             For Each Arg As TMyArgument In _List
                 If Arg.ParameterName = AName Then Return Arg
             Next

@@ -91,7 +91,7 @@ Public Class TMyCharacterSets
       Collation._ID = myQuery.FieldAsInteger("id")
       Collation._IsDefault = myQuery.FieldAsString("is_default")
       Collation._IsCompiled = myQuery.FieldAsString("is_compiled")
-      Collation._Sortlen = myQuery.FieldAsInteger("sort_len")
+      Collation._Sortlen = myQuery.FieldAsInteger("sortlen")
       CharacterSet._List.Add(Collation)
       ' Adding after the collation means the set already holds at least one entry when it enters
       ' _List.
@@ -306,7 +306,7 @@ Public Class TMyCollations
       Collation._ID = myQuery.FieldAsInteger("id")
       Collation._IsDefault = myQuery.FieldAsString("is_default")
       Collation._IsCompiled = myQuery.FieldAsString("is_compiled")
-      Collation._Sortlen = myQuery.FieldAsInteger("sort_len")
+      Collation._Sortlen = myQuery.FieldAsInteger("sortlen")
       _List.Add(Collation)
       myQuery.MoveNext()
     End While

@@ -376,9 +376,8 @@ Public Class TMyTable
             ' The always-true 1=1 lets Conditions start with AND or OR, for example "and price >
             ' 100".
             Me.MyQuery.SQL.AppendLine("1=1")
-            ' Conditions is added as SQL text with no line break after it, so when paging follows
-            ' it must end in a space or newline.
-            Me.MyQuery.SQL.Append(Me._Conditions)
+            ' Conditions is added as SQL text and ends its line, so paging can follow it.
+            Me.MyQuery.SQL.AppendLine(Me._Conditions)
         End If
         If Me._Limit > 0 Then
             ' For example, Limit 100 and Offset 200 return rows 201 to 300 of the result, which
@@ -446,7 +445,7 @@ Public Class TMyTable
         Me.MyQuery.SQL.AppendLine(" information_schema.tables")
         Me.MyQuery.SQL.AppendLine("where")
         Me.MyQuery.SQL.AppendLine("table_schema=?table_schema")
-        Me.MyQuery.SQL.AppendLine("and table_type like '%VIEW%'")
+        Me.MyQuery.SQL.AppendLine("and table_type like '%TABLE%'")
         Me.MyQuery.SQL.AppendLine("and table_name=?table_name")
         Me.MyQuery.DeclareAndSet("table_schema", Me.DatabaseName)
         Me.MyQuery.DeclareAndSet("table_name", Me.TableName)

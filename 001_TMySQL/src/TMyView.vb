@@ -280,9 +280,8 @@ Public Class TMyView
             Me.MyQuery.SQL.AppendLine("where")
             ' The 1=1 lets Conditions begin with AND or OR.
             Me.MyQuery.SQL.AppendLine("1=1")
-            ' No line break follows Conditions, so it must end in whitespace when a limit clause
-            ' comes next.
-            Me.MyQuery.SQL.Append(Me._Conditions)
+            ' A line break follows Conditions, so a limit clause can come next.
+            Me.MyQuery.SQL.AppendLine(Me._Conditions)
         End If
         If Me._Limit > 0 Then
             ' For example, Limit 50 and Offset 0 return the first 50 rows in whatever order the

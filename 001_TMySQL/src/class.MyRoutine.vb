@@ -314,6 +314,7 @@ Public Class TMyFunction
 
             '[W] SQL文と、パラメタの設定をする
             .CommandText = SQLText
+            .CommandType = CommandType.Text
             SetParam(Query.Command)
 
             '[W] 実行
@@ -713,8 +714,8 @@ Public Class TMyProcedure
             '[R] 処理後、結果セットを取得する
             SetResult(Query.Command)
 
-            ' CommandType is not reset here, so the command stays in StoredProcedure mode
-            ' after this call.
+            ' CommandType stays StoredProcedure; TMyQuery.Execute and TMyFunction.Execute set
+            ' their own.
             .Parameters.Clear()
             .CommandText = String.Empty
         End With

@@ -345,12 +345,11 @@ Public Class TMySystemView
             .SQL.AppendLine(" `" & TableSchema & "`.`" & TableName & "`")
 
             ' 1=1 lets Conditions start with a connector. Example: Conditions "and id > 10"
-            ' gives where 1=1 and id > 10. Conditions is appended without a line break, so
-            ' when Limit is set it must end in a space or line break to stay apart from limit.
+            ' gives where 1=1 and id > 10. Conditions ends its line, so limit stays apart.
             If _Conditions.Length > 0 Then
                 .SQL.AppendLine("where")
                 .SQL.AppendLine("1=1")
-                .SQL.Append(_Conditions)
+                .SQL.AppendLine(_Conditions)
             End If
 
             ' A Limit of 0 or less fetches every row and ignores Offset. Example: Limit 100
