@@ -23,9 +23,13 @@ SQL
 done
 packages=$(dotnet nuget locals global-packages --list | sed 's/^global-packages: *//')
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+log=$(mktemp)
 status=0
 for tests in 001_TMySQL/tests 002_TSQLite/tests; do
   dotnet build "$tests" -nologo -v q
-  xvfb-run -a mono "$runner" "$tests"/bin/Debug/net48/*.Tests.dll -parallel none || status=1
+  xvfb-run -a mono "$runner" "$tests"/bin/Debug/net48/*.Tests.dll -parallel none | tee -a "$log" || status=1
 done
+sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' "$log" |
+  awk '{t += $1; e += $2; f += $3; s += $4} END {print t - e - f - s " passed, " e + f " failed, " s " skipped"}'
+rm -f "$log"
 exit $status
