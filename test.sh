@@ -15,12 +15,10 @@ fi
 mysqladmin ping >/dev/null 2>&1 || service mariadb start
 TMYSQL_USER=${TMYSQL_USER:-tmysql}
 TMYSQL_PASSWORD=${TMYSQL_PASSWORD:-tmysql-pass}
-for host in localhost 127.0.0.1; do
-  mysql -uroot <<SQL
-CREATE USER IF NOT EXISTS '$TMYSQL_USER'@'$host' IDENTIFIED BY '$TMYSQL_PASSWORD';
-GRANT ALL PRIVILEGES ON *.* TO '$TMYSQL_USER'@'$host' WITH GRANT OPTION;
+mysql -uroot <<SQL
+CREATE USER IF NOT EXISTS '$TMYSQL_USER'@'localhost' IDENTIFIED BY '$TMYSQL_PASSWORD';
+GRANT ALL PRIVILEGES ON *.* TO '$TMYSQL_USER'@'localhost' WITH GRANT OPTION;
 SQL
-done
 packages=$(dotnet nuget locals global-packages --list | sed 's/^global-packages: *//')
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 log=$(mktemp)

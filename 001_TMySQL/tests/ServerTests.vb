@@ -55,7 +55,7 @@ Public Class ServerTests
     End Sub
 
     <Fact>
-    Public Sub BadStatementsRaiseQueryExceptionsAndRollBack()
+    Public Sub BadStatementsRaiseQueryExceptions()
         Dim lvSession = ServerFixture.NewSession()
         Assert.Throws(Of EMySQLQueryException)(Sub() ServerFixture.Run(lvSession, "selec 1"))
         Assert.Throws(Of EMySQLQueryException)(Sub() ServerFixture.Run(lvSession, "insert into nowhere values(1)"))
