@@ -22,10 +22,6 @@ Public Class SchemaTests
         Return Enumerable.Range(0, AColumns.Count).Select(Function(i) AColumns(i).ColumnName).ToArray
     End Function
 
-    Private Shared Function FirstColumn(ATable As DataTable, AName As String) As String()
-        Return ATable.Rows.Cast(Of DataRow).Select(Function(r) r(AName).ToString).ToArray
-    End Function
-
     ''' <summary>
     ''' SaveData's file and CopyData's clipboard both hold the last result as tab-separated text.
     ''' </summary>
@@ -78,13 +74,13 @@ Public Class SchemaTests
         lvTable.Limit = 10
         lvTable.Offset = 1
         lvTable.RefreshData()
-        Assert.Equal({"cherry"}, FirstColumn(lvTable.DataTable, "name"))
+        Assert.Equal({"cherry"}, ServerFixture.Values(lvTable.DataTable, "name"))
         lvTable.Conditions = String.Empty
         lvTable.RefreshData()
-        Assert.Equal({"banana", "cherry"}, FirstColumn(lvTable.DataTable, "name"))
+        Assert.Equal({"banana", "cherry"}, ServerFixture.Values(lvTable.DataTable, "name"))
         AssertSavedAndCopied(lvTable)
         lvTable.PrefixLength = 2
-        Assert.Equal({"c0", "c1", "c2"}, FirstColumn(lvTable.GetCardinarySet("name"), "count"))
+        Assert.Equal({"c0", "c1", "c2"}, ServerFixture.Values(lvTable.GetCardinarySet("name"), "count"))
     End Sub
 
     <Fact>
@@ -114,7 +110,7 @@ Public Class SchemaTests
         lvView.Conditions = "and price > 1"
         lvView.Limit = 10
         lvView.RefreshData()
-        Assert.Equal({"apple"}, FirstColumn(lvView.DataTable, "name"))
+        Assert.Equal({"apple"}, ServerFixture.Values(lvView.DataTable, "name"))
         AssertSavedAndCopied(lvView)
     End Sub
 

@@ -37,6 +37,10 @@ Public Class ServerFixture
         Return lvQuery
     End Function
 
+    Public Shared Function Values(ATable As DataTable, AColumnName As String) As String()
+        Return ATable.Rows.Cast(Of DataRow).Select(Function(r) r(AColumnName).ToString).ToArray
+    End Function
+
     Public Sub New()
         Dim lvSession = NewSession(String.Empty)
         For Each lvSQL In {

@@ -2,10 +2,6 @@ Imports Xunit
 
 <Collection("server")>
 Public Class ServerTests
-    Private Shared Function Column(ATable As DataTable, AIndex As Integer) As String()
-        Return ATable.Rows.Cast(Of DataRow).Select(Function(r) r(AIndex).ToString).ToArray
-    End Function
-
     <Fact>
     Public Sub SessionOpensClosesAndRejectsAWrongPassword()
         Dim lvSession = ServerFixture.NewSession()
@@ -78,11 +74,11 @@ Public Class ServerTests
     Public Sub ServerInfoRunsTheChosenListFilteredByCondition()
         Dim lvInfo As New TMyServerInfo(ServerFixture.NewSession()) With {.SelectedIndex = 2, .Condition = "version_comm"}
         lvInfo.Refresh()
-        Assert.Equal({"version_comment"}, Column(lvInfo.DataTable, 0))
+        Assert.Equal({"version_comment"}, ServerFixture.Values(lvInfo.DataTable, "Variable_name"))
         lvInfo.SelectedIndex = 1
         lvInfo.Condition = String.Empty
         lvInfo.Refresh()
-        Assert.Contains("Uptime", Column(lvInfo.DataTable, 0))
+        Assert.Contains("Uptime", ServerFixture.Values(lvInfo.DataTable, "Variable_name"))
     End Sub
 
     <Fact>
@@ -91,8 +87,8 @@ Public Class ServerTests
         lvStatus.FlushStatus()
         For Each lvGroup In {Tuple.Create(lvStatus.SelectStatus, "Select_"), Tuple.Create(lvStatus.HandlerStatus, "Handler_"),
                              Tuple.Create(lvStatus.SortStatus, "Sort_"), Tuple.Create(lvStatus.CreatedStatus, "Created_")}
-            Assert.NotEmpty(Column(lvGroup.Item1, 0))
-            Assert.All(Column(lvGroup.Item1, 0), Sub(n) Assert.StartsWith(lvGroup.Item2, n))
+            Assert.NotEmpty(ServerFixture.Values(lvGroup.Item1, "Variable_name"))
+            Assert.All(ServerFixture.Values(lvGroup.Item1, "Variable_name"), Sub(n) Assert.StartsWith(lvGroup.Item2, n))
         Next
     End Sub
 
@@ -110,8 +106,8 @@ Public Class ServerTests
         lvList = New TMyProcessList(lvSession, True)
         lvList.Refresh()
         Assert.Equal(lvOwnID, lvList.MyProcessID)
-        Assert.NotEmpty(Column(lvList.DataTable, 0))
-        Assert.DoesNotContain(lvOwnID.ToString, Column(lvList.DataTable, 0))
+        Assert.NotEmpty(ServerFixture.Values(lvList.DataTable, "ID"))
+        Assert.DoesNotContain(lvOwnID.ToString, ServerFixture.Values(lvList.DataTable, "ID"))
     End Sub
 
     <Fact>
