@@ -35,7 +35,7 @@ Public Class TMyConnectList
   End Property
 
   Private Function IncludeTrailingPathDelimiter(ByVal APath As String) As String
-    If Left(APath, 1) <> "\" Then Return APath & "\"
+    If Right(APath, 1) <> "\" Then Return APath & "\"
     Return APath
   End Function
 
@@ -142,8 +142,8 @@ Public Class TMyConnectList
     Dim MyStream As StreamReader
     '
     If Not File.Exists(ListFile()) Then Exit Sub
-    DecryptFile(ListFile(), DecriptedListFile(), Password)
     Try
+      DecryptFile(ListFile(), DecriptedListFile(), Password)
       MyStream = New StreamReader(DecriptedListFile(), Encoding.UTF8)
       Try
         ' Peek returns -1 at the end of the file. A line with fewer than four tab-separated fields
@@ -256,16 +256,19 @@ Public Class TMyConnectList
     Dim fout As New FileStream(destFile, FileMode.Create, FileAccess.Write)
     Dim b As Byte() = New Byte((1024) - 1) {}
     Dim numBytesRead As Integer = 0
-    Do
-      numBytesRead = decStream.Read(b, 0, b.Length)
-      If numBytesRead = 0 Then Exit Do
-      fout.Write(b, 0, numBytesRead)
-    Loop
-    '
-    fout.Close()
+    Try
+      Do
+        numBytesRead = decStream.Read(b, 0, b.Length)
+        If numBytesRead = 0 Then Exit Do
+        fout.Write(b, 0, numBytesRead)
+      Loop
+    Finally
+      ' Both files are released even when Read throws.
+      fout.Close()
+      fin.Close()
+    End Try
     decStream.Close()
     decryptor.Dispose()
-    fin.Close()
   End Sub
 
 End Class

@@ -85,9 +85,9 @@ Public Class TMyInnoDBStatus
         _RowOperations.Clear()
 
         For i As Integer = 0 To _RawResult.Count - 1
-            ' Any line that starts with three dashes advances every open section, so a dashed line
-            ' inside a section's body ends that section.
-            If _RawResult(i).Length >= 3 AndAlso _RawResult(i).Substring(0, 3) = "---" Then
+            ' A line of three or more dashes and nothing else advances every open section. Body
+            ' lines such as "---TRANSACTION ..." or "---BUFFER POOL 0" stay in their section.
+            If _RawResult(i).Length >= 3 AndAlso _RawResult(i).Trim("-"c).Length = 0 Then
                 Increment(lvBackGroundThread)
                 Increment(lvSemaphores)
                 Increment(lvTransactions)

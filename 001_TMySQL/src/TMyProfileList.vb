@@ -104,7 +104,7 @@ Public Class TMyProfileList
     ' IDisposable
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposedValue Then
-
+            MyQuery.Dispose()
         End If
         Me.disposedValue = True
     End Sub

@@ -167,6 +167,7 @@ Public Class TMyQuery
             Dim lvRowString As New Text.StringBuilder
             Dim lvString As New Text.StringBuilder
             Dim lvColumnString As String
+            If _DataSet Is Nothing Then Return String.Empty
             Dim lvDataTable = _DataSet.Tables(0)
             Dim lvFieldCount As Integer = lvDataTable.Columns.Count
             Dim lvLastIndex As Integer = lvFieldCount - 1

@@ -156,9 +156,9 @@ Public Class TMySession
     Public ReadOnly Property ConnectionString() As String
         Get
             ' For example, HostName db1, DatabaseName sales, UserName app and the default port
-            ' give "Data Source=db1;database=sales;User Id=app;Password=<password>;Port=3306". The
-            ' string is rebuilt on every read.
-            Return "Data Source=" & HostName & ";database=" & DatabaseName & ";User Id=" & UserName & ";Password=" & Password & ";Port=" & Port.ToString
+            ' give "server=db1;database=sales;user id=app;password=<password>;port=3306". The
+            ' builder quotes values that hold ; or =. The string is rebuilt on every read.
+            Return New MySqlConnectionStringBuilder With {.Server = HostName, .Database = DatabaseName, .UserID = UserName, .Password = Password, .Port = Port}.ConnectionString
         End Get
     End Property
 #End Region
@@ -198,6 +198,7 @@ Public Class TMySession
     ' IDisposable
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposedValue Then
+            _conn.Dispose()
         End If
         Me.disposedValue = True
     End Sub

@@ -62,7 +62,7 @@ Public Class TMySystemViews
             LTable._TableRows = MyQuery.FieldAsInteger("table_rows")
             LTable._AvgRowLength = MyQuery.FieldAsInteger("avg_row_length")
             LTable._DataLength = MyQuery.FieldAsInteger("data_length")
-            LTable._MaxDataLength = MyQuery.FieldAsInteger("max_data_length")
+            LTable._MaxDataLength = Val(MyQuery.FieldAsString("max_data_length"))
             LTable._IndexLength = MyQuery.FieldAsInteger("index_length")
             LTable._DataFree = MyQuery.FieldAsInteger("data_free")
             LTable._AutoIncrement = MyQuery.FieldAsInteger("auto_increment")

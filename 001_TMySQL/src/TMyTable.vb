@@ -7,10 +7,9 @@ Public Class TMyTable
     ''<summary>テーブルの列を削除します．</summary>
     Public Sub DropColumn(ByVal AColumnName As String)
         ' The column name has each backtick doubled so it stays one quoted identifier. Schema and
-        ' table come from TableSchema and TableName, which hold values only after
-        ' RefreshDefinition has found a row.
+        ' table come from DatabaseName and ObjectName, so this works before RefreshDefinition.
         Query.Clear()
-        Query.SQL.Append("ALTER TABLE `").Append(TableSchema).Append("`.`").Append(TableName).AppendLine("`")
+        Query.SQL.Append("ALTER TABLE `").Append(DatabaseName).Append("`.`").Append(ObjectName).AppendLine("`")
         Query.SQL.Append(" DROP `").Append(Replace(AColumnName, "`", "``")).Append("`")
         ' This runs through the shared query, so any result the query held before is replaced.
         Query.Execute()
@@ -89,7 +88,7 @@ Public Class TMyTable
     Friend _TableRows As Integer
     Friend _AvgRowLength As Integer
     Friend _DataLength As Integer
-    Friend _MaxDataLength As Integer
+    Friend _MaxDataLength As Long
     Friend _IndexLength As Integer
     Friend _DataFree As Integer
     Friend _AutoIncrement As Integer
@@ -150,7 +149,7 @@ Public Class TMyTable
             Return Me._DataLength
         End Get
     End Property
-    Public ReadOnly Property MaxDataLength As Integer
+    Public ReadOnly Property MaxDataLength As Long
         Get
             Return Me._MaxDataLength
         End Get
@@ -368,7 +367,7 @@ Public Class TMyTable
         Me.MyQuery.SQL.AppendLine("select")
         Me.MyQuery.SQL.AppendLine(" *")
         Me.MyQuery.SQL.AppendLine("from")
-        Me.MyQuery.SQL.AppendLine(" `" & Me.TableSchema & "`.`" & Me.TableName & "`")
+        Me.MyQuery.SQL.AppendLine(" `" & Me.DatabaseName & "`.`" & Me.ObjectName & "`")
         ' Conditions must not be Nothing, since its Length is read. An empty string means no
         ' filter.
         If Me._Conditions.Length > 0 Then
@@ -393,11 +392,11 @@ Public Class TMyTable
         Windows.Forms.Clipboard.SetText(Me.MyQuery.DataSetText(TMyQuery.TColSeparator.csTab))
     End Sub
     Public Sub RefreshAll() Implements IHasColumns.RefreshAll
-        ' RefreshTrigger runs before RefreshDefinition, so it uses the TableSchema and TableName
-        ' already loaded.
+        ' RefreshDefinition runs first, so RefreshColumn and RefreshTrigger use the TableSchema and
+        ' TableName it has just loaded.
+        Me.RefreshDefinition()
         Me.RefreshColumn()
         Me.RefreshTrigger()
-        Me.RefreshDefinition()
     End Sub
     Public Sub SaveData(ByVal AFileName As String) Implements IHasColumns.SaveData
         ' False overwrites an existing file, and Encoding.UTF8 makes the writer emit a byte order
@@ -448,7 +447,7 @@ Public Class TMyTable
         Me.MyQuery.SQL.AppendLine("and table_type like '%TABLE%'")
         Me.MyQuery.SQL.AppendLine("and table_name=?table_name")
         Me.MyQuery.DeclareAndSet("table_schema", Me.DatabaseName)
-        Me.MyQuery.DeclareAndSet("table_name", Me.TableName)
+        Me.MyQuery.DeclareAndSet("table_name", Me.ObjectName)
         Me.MyQuery.Execute()
         ' With no matching row, every field keeps its previous value.
         If Not Me.MyQuery.Eof Then
@@ -462,7 +461,7 @@ Public Class TMyTable
             Me._TableRows = Me.MyQuery.FieldAsInteger("table_rows")
             Me._AvgRowLength = Me.MyQuery.FieldAsInteger("avg_row_length")
             Me._DataLength = Me.MyQuery.FieldAsInteger("data_length")
-            Me._MaxDataLength = Me.MyQuery.FieldAsInteger("max_data_length")
+            Me._MaxDataLength = Val(Me.MyQuery.FieldAsString("max_data_length"))
             Me._IndexLength = Me.MyQuery.FieldAsInteger("index_length")
             Me._DataFree = Me.MyQuery.FieldAsInteger("data_free")
             Me._AutoIncrement = Me.MyQuery.FieldAsInteger("auto_increment")
@@ -511,16 +510,16 @@ Public Class TMyTable
         Me.MyQuery.Clear()
         Me.MyQuery.SQL.AppendLine("select")
         ' AColumnName is inserted as written, so it must already be a valid column expression.
-        Me.MyQuery.SQL.Append(" count(distinct ").Append(AColumnName).Append(") / count(*) as c0")
+        Me.MyQuery.SQL.Append(" count(distinct ").Append(AColumnName).AppendLine(") / count(*) as c0")
         ' One column is added per prefix length, all computed in a single query: c1 uses the first
         ' character, c2 the first two, and so on up to PrefixLength.
         For i As Integer = 1 To Me._PrefixLength
             Me.MyQuery.SQL.Append(",count(distinct left(").Append(AColumnName).Append(",").Append(i.ToString).Append(")) / count(*) as c").AppendLine(i.ToString)
         Next
         Me.MyQuery.SQL.AppendLine("from")
-        ' This uses the loaded _TableSchema and _TableName rather than DatabaseName and
-        ' ObjectName.
-        Me.MyQuery.SQL.Append(" `").Append(Me._TableSchema).Append("`.`").Append(Me._TableName).AppendLine("`")
+        ' DatabaseName and ObjectName come from the constructor, so this works before
+        ' RefreshDefinition has run.
+        Me.MyQuery.SQL.Append(" `").Append(Me.DatabaseName).Append("`.`").Append(Me.ObjectName).AppendLine("`")
         ' On an empty table count(*) is 0, so MySQL returns NULL for each division, which lands as
         ' DBNull in the value column.
         Me.MyQuery.Execute()

@@ -62,7 +62,7 @@ Public Class TMyTables
             Table._TableRows = MyQuery.FieldAsInteger("table_rows")
             Table._AvgRowLength = MyQuery.FieldAsInteger("avg_row_length")
             Table._DataLength = MyQuery.FieldAsInteger("data_length")
-            Table._MaxDataLength = MyQuery.FieldAsInteger("max_data_length")
+            Table._MaxDataLength = Val(MyQuery.FieldAsString("max_data_length"))
             Table._IndexLength = MyQuery.FieldAsInteger("index_length")
             Table._DataFree = MyQuery.FieldAsInteger("data_free")
             Table._AutoIncrement = MyQuery.FieldAsInteger("auto_increment")

@@ -815,7 +815,8 @@ Public Class TMyTablePrivileges
 
   ''' <summary>
   ''' Table_priv is a comma-separated set of rights. Each property tests for its word as a
-  ''' case-sensitive substring of that set.
+  ''' case-sensitive substring of that set; CreatePriv matches the whole entry, since Create View
+  ''' also holds the word.
   ''' </summary>
   Public ReadOnly Property SelectPriv As Boolean
     Get
@@ -843,7 +844,7 @@ Public Class TMyTablePrivileges
 
   Public ReadOnly Property CreatePriv As Boolean
     Get
-      Return _TablePriv.Contains("Create")
+      Return Split(_TablePriv, ",").Contains("Create")
     End Get
   End Property
 
@@ -1178,8 +1179,9 @@ Public Class TMyUser
 
   ' IDisposable
   Protected Overridable Sub Dispose(disposing As Boolean)
-    ' Disposes the five lists. The flag makes a second Dispose do nothing.
+    ' Disposes the five lists and the query they share. The flag makes a second Dispose do nothing.
     If Not Me.disposedValue Then
+      _Query.Dispose()
       _GlobalPrivs.Dispose()
       _TablePrivs.Dispose()
       _ColumnPrivs.Dispose()
@@ -1269,6 +1271,7 @@ Public Class TMyUserList
   ' IDisposable
   Protected Overridable Sub Dispose(disposing As Boolean)
     If Not Me.disposedValue Then
+      _UserList.ForEach(Sub(u) u.Dispose())
       _UserList.Clear()
       _Query.Dispose()
     End If

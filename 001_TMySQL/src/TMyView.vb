@@ -274,7 +274,7 @@ Public Class TMyView
         Me.MyQuery.SQL.AppendLine("select")
         Me.MyQuery.SQL.AppendLine(" *")
         Me.MyQuery.SQL.AppendLine("from")
-        Me.MyQuery.SQL.AppendLine(" `" & Me.TableSchema & "`.`" & Me.TableName & "`")
+        Me.MyQuery.SQL.AppendLine(" `" & Me.DatabaseName & "`.`" & Me.ObjectName & "`")
         ' Conditions must not be Nothing. An empty string means no filter.
         If Me._Conditions.Length > 0 Then
             Me.MyQuery.SQL.AppendLine("where")
@@ -297,10 +297,10 @@ Public Class TMyView
         Windows.Forms.Clipboard.SetText(Me.MyQuery.DataSetText(TMyQuery.TColSeparator.csTab))
     End Sub
     Public Sub RefreshAll() Implements IHasColumns.RefreshAll
-        Me.RefreshColumn()
-        ' RefreshTrigger runs before RefreshDefinition, so it uses the names already loaded.
-        Me.RefreshTrigger()
+        ' RefreshDefinition runs first, so RefreshColumn and RefreshTrigger use the names it loads.
         Me.RefreshDefinition()
+        Me.RefreshColumn()
+        Me.RefreshTrigger()
     End Sub
     Public Sub SaveData(ByVal AFileName As String) Implements IHasColumns.SaveData
         ' Any existing file is overwritten, and the text is written as UTF-8 with a byte order
@@ -340,7 +340,7 @@ Public Class TMyView
         ' read.
         Me.MyQuery.SQL.AppendLine(" table_name")
         Me.MyQuery.DeclareAndSet("table_schema", Me.DatabaseName)
-        Me.MyQuery.DeclareAndSet("table_name", Me.TableName)
+        Me.MyQuery.DeclareAndSet("table_name", Me.ObjectName)
         Me.MyQuery.Execute()
         ' If nothing matches, all fields stay unchanged, including the definition that Source
         ' returns.
@@ -384,14 +384,14 @@ Public Class TMyView
         Me.MyQuery.SQL.AppendLine("select")
         ' This is the ratio of distinct values to rows; for example, 500 distinct values in 2000
         ' rows give c0 = 0.25. AColumnName is used as written.
-        Me.MyQuery.SQL.Append(" count(distinct ").Append(AColumnName).Append(") / count(*) as c0")
+        Me.MyQuery.SQL.Append(" count(distinct ").Append(AColumnName).AppendLine(") / count(*) as c0")
         For i As Integer = 1 To Me._PrefixLength
             ' This adds c1 up to cN for prefixes of 1 to PrefixLength characters. A PrefixLength
             ' of 0 or less adds none.
             Me.MyQuery.SQL.Append(",count(distinct left(").Append(AColumnName).Append(",").Append(i.ToString).Append(")) / count(*) as c").AppendLine(i.ToString)
         Next
         Me.MyQuery.SQL.AppendLine("from")
-        Me.MyQuery.SQL.Append(" `").Append(Me._TableSchema).Append("`.`").Append(Me._TableName).AppendLine("`")
+        Me.MyQuery.SQL.Append(" `").Append(Me.DatabaseName).Append("`.`").Append(Me.ObjectName).AppendLine("`")
         ' An empty view gives count(*) = 0, so MySQL returns NULL for each ratio, which is stored
         ' as DBNull.
         Me.MyQuery.Execute()

@@ -132,8 +132,8 @@ Public Class TMySystemView
             Return _DataLength
         End Get
     End Property
-    Friend _MaxDataLength As Integer
-    Public ReadOnly Property MaxDataLength() As Integer
+    Friend _MaxDataLength As Long
+    Public ReadOnly Property MaxDataLength() As Long
         Get
             Return _MaxDataLength
         End Get
@@ -340,9 +340,8 @@ Public Class TMySystemView
             .SQL.AppendLine("select")
             .SQL.AppendLine(" *")
             .SQL.AppendLine("from")
-            ' TableSchema and TableName are set only by RefreshDefinition, so this names the
-            ' view only after that method has found its row.
-            .SQL.AppendLine(" `" & TableSchema & "`.`" & TableName & "`")
+            ' Named by DatabaseName and ObjectName, so this works before RefreshDefinition.
+            .SQL.AppendLine(" `" & DatabaseName & "`.`" & ObjectName & "`")
 
             ' 1=1 lets Conditions start with a connector. Example: Conditions "and id > 10"
             ' gives where 1=1 and id > 10. Conditions ends its line, so limit stays apart.
@@ -390,12 +389,12 @@ Public Class TMySystemView
     End Sub
     ''' <summary>
     ''' Runs three queries on MyQuery, so any rows from RefreshData are replaced.
-    ''' RefreshDefinition runs last.
+    ''' RefreshDefinition runs first, so the other two use the names it loads.
     ''' </summary>
     Public Sub RefreshAll() Implements IHasColumns.RefreshAll
+        RefreshDefinition()
         RefreshColumn()
         RefreshTrigger()
-        RefreshDefinition()
     End Sub
     Public Sub SaveData(ByVal AFileName As String) Implements IHasColumns.SaveData
         ' False overwrites an existing file. Encoding.UTF8 writes a byte order mark at the
@@ -445,7 +444,7 @@ Public Class TMySystemView
             .SQL.AppendLine("and table_type like '%SYSTEM VIEW%'")
 
             .DeclareAndSet("table_schema", DatabaseName)
-            .DeclareAndSet("table_name", TableName)
+            .DeclareAndSet("table_name", ObjectName)
 
             .Execute()
             If .Eof = False Then
@@ -459,7 +458,7 @@ Public Class TMySystemView
                 _TableRows = .FieldAsInteger("table_rows")
                 _AvgRowLength = .FieldAsInteger("avg_row_length")
                 _DataLength = .FieldAsInteger("data_length")
-                _MaxDataLength = .FieldAsInteger("max_data_length")
+                _MaxDataLength = Val(.FieldAsString("max_data_length"))
                 _IndexLength = .FieldAsInteger("index_length")
                 _DataFree = .FieldAsInteger("data_free")
                 _AutoIncrement = .FieldAsInteger("auto_increment")
@@ -514,14 +513,13 @@ Public Class TMySystemView
             ' AColumnName is written in as given, without backticks, so a name that needs
             ' quoting must arrive quoted. On an empty view count(*) is 0, MySQL returns NULL
             ' for the division, and value holds DBNull.
-            .SQL.Append(" count(distinct ").Append(AColumnName).Append(") / count(*) as c0")
+            .SQL.Append(" count(distinct ").Append(AColumnName).AppendLine(") / count(*) as c0")
             For intC As Integer = 1 To _PrefixLength
                 .SQL.Append(",count(distinct left(").Append(AColumnName).Append(",").Append(intC.ToString()).Append(")) / count(*) as c").AppendLine(intC.ToString())
             Next
             .SQL.AppendLine("from")
-            ' Uses _TableSchema and _TableName, which are empty until RefreshDefinition has
-            ' found the view.
-            .SQL.Append(" `").Append(_TableSchema).Append("`.`").Append(_TableName).AppendLine("`")
+            ' Named by DatabaseName and ObjectName, so this works before RefreshDefinition.
+            .SQL.Append(" `").Append(DatabaseName).Append("`.`").Append(ObjectName).AppendLine("`")
             '[R]
             .Execute()
 

@@ -48,5 +48,9 @@ Public Class NoServerTests
         lvList = New TMyConnectList()
         Assert.Equal(1, lvList.Count)
         Assert.Equal("bob", lvList(0).UserName)
+        File.WriteAllText(lvList.ListFile, "not encrypted")
+        Assert.Throws(Of Security.Cryptography.CryptographicException)(Function() New TMyConnectList())
+        Assert.False(File.Exists(lvList.DecriptedListFile))
+        File.Delete(lvList.ListFile)
     End Sub
 End Class

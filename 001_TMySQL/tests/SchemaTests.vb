@@ -81,17 +81,20 @@ Public Class SchemaTests
         AssertSavedAndCopied(lvTable)
         lvTable.PrefixLength = 2
         Assert.Equal({"c0", "c1", "c2"}, ServerFixture.Values(lvTable.GetCardinarySet("name"), "count"))
+        lvTable.PrefixLength = 0
+        Assert.Equal({"c0"}, ServerFixture.Values(lvTable.GetCardinarySet("name"), "count"))
     End Sub
 
     <Fact>
     Public Sub TableRefreshDefinitionReadsTheChangedCommentAndDropColumnRemovesAColumn()
         Dim lvSession = ServerFixture.NewSession()
-        ServerFixture.Run(lvSession, "create table scratch(a int, b int)")
+        ServerFixture.Run(lvSession, "create table scratch(a int, b int) engine=MyISAM")
         Try
             Dim lvTable = Find(Of TMyTable)(Database(lvSession).Tables, "scratch")
             ServerFixture.Run(lvSession, "alter table scratch comment = ?p0", "fruit")
             lvTable.RefreshDefinition()
             Assert.Equal("fruit", lvTable.TableComment)
+            Assert.True(lvTable.MaxDataLength > Integer.MaxValue)
             lvTable.DropColumn("b")
             lvTable.RefreshColumn()
             Assert.Equal({"a"}, ColumnNames(lvTable.Columns))
@@ -112,6 +115,7 @@ Public Class SchemaTests
         lvView.RefreshData()
         Assert.Equal({"apple"}, ServerFixture.Values(lvView.DataTable, "name"))
         AssertSavedAndCopied(lvView)
+        Assert.Equal({"c0"}, ServerFixture.Values(lvView.GetCardinarySet("name"), "count"))
     End Sub
 
     <Fact>
@@ -125,6 +129,7 @@ Public Class SchemaTests
         lvView.RefreshData()
         Assert.Equal(1, lvView.DataTable.Rows.Count)
         AssertSavedAndCopied(lvView)
+        Assert.Equal({"c0"}, ServerFixture.Values(lvView.GetCardinarySet("maxlen"), "count"))
     End Sub
 
     <Fact>
@@ -167,6 +172,7 @@ Public Class SchemaTests
         Assert.False(lvUser.DatabasePrivs(ServerFixture.SCHEMA).InsertPriv)
         Assert.Equal(1, lvUser.TablePrivs.Count)
         Assert.True(lvUser.TablePrivs.Items(0).InsertPriv AndAlso lvUser.TablePrivs.Items(0).TableName = "fruit")
+        Assert.False(lvUser.TablePrivs.Items(0).CreatePriv)
         Assert.Equal("name", lvUser.ColumnPrivs.Items(0).ColumnName)
         Assert.True(lvUser.ColumnPrivs.Items(0).UpdatePriv)
         Assert.Equal("addup", lvUser.ProcPrivs(0).RoutineName)

@@ -60,7 +60,7 @@ Public Class ServerFixture
         Run(lvSession, "create user 'tmysql_grantee'@'localhost' identified by ?p0", "grantee-pass")
         For Each lvSQL In {
             "grant select on tmysql_test.* to 'tmysql_grantee'@'localhost'",
-            "grant insert on tmysql_test.fruit to 'tmysql_grantee'@'localhost'",
+            "grant insert, create view on tmysql_test.fruit to 'tmysql_grantee'@'localhost'",
             "grant update(name) on tmysql_test.fruit to 'tmysql_grantee'@'localhost'",
             "grant execute on function tmysql_test.addup to 'tmysql_grantee'@'localhost'"}
             Run(lvSession, lvSQL)

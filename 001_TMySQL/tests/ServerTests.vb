@@ -10,6 +10,9 @@ Public Class ServerTests
         Assert.False(lvSession.Connected)
         lvSession.Password = "wrong"
         Assert.Throws(Of EMySQLSessionException)(Sub() lvSession.Connected = True)
+        lvSession = ServerFixture.NewSession()
+        lvSession.Dispose()
+        Assert.False(lvSession.Connected)
     End Sub
 
     <Fact>
@@ -122,8 +125,13 @@ Public Class ServerTests
 
     <Fact>
     Public Sub InnoDBStatusSplitsTheReportIntoSections()
+        Dim lvOther = ServerFixture.NewSession()
+        ServerFixture.Run(lvOther, "start transaction")
+        ServerFixture.Run(lvOther, "select * from fruit for update")
         Dim lvStatus As New TMyInnoDBStatus(ServerFixture.NewSession())
         lvStatus.Refresh()
+        ServerFixture.Run(lvOther, "rollback")
+        Assert.Contains("---TRANSACTION", lvStatus.Transactions)
         Dim lvSections = {lvStatus.BackGroundThread, lvStatus.Semaphores, lvStatus.Transactions, lvStatus.FileIO,
                           lvStatus.Log, lvStatus.BufferPoolAndMemory, lvStatus.RowOperations}
         Dim lvTitles = {"BACKGROUND THREAD", "SEMAPHORES", "TRANSACTIONS", "FILE I/O", "LOG", "BUFFER POOL AND MEMORY", "ROW OPERATIONS"}

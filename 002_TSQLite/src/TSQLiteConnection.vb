@@ -138,21 +138,23 @@ Public Class TSQLiteConnection
 
     ''' <summary>
     ''' Sends the current Password value to the connection as its new key. A closed connection is
-    ''' opened for the call and closed again, so on success the caller's connected state is
-    ''' unchanged.
+    ''' reopened with the connection string, and so the key, of its last open for the call and
+    ''' closed again, so the caller's connected state is unchanged.
     ''' </summary>
     Public Sub ChangePassword()
         Dim WasConnected As Boolean = Me.Connected
 
         If (Not WasConnected) Then
-            Me.Connected = True
+            _Conn.Open()
         End If
 
-        _Conn.ChangePassword(_Password)
-
-        If (Not WasConnected) Then
-            Me.Connected = False
-        End If
+        Try
+            _Conn.ChangePassword(_Password)
+        Finally
+            If (Not WasConnected) Then
+                Me.Connected = False
+            End If
+        End Try
     End Sub
 
     Public Property FileName() As String

@@ -169,8 +169,9 @@ Public Class TSQLiteQuery
     Private Sub ExecuteSelect()
         Try
             _Cmd.CommandText = SQL.ToString
-            _da = New SQLiteDataAdapter
-            _da.SelectCommand = _Cmd
+            ' Given to the constructor, the command stays owned by this query, so Close can dispose
+            ' the adapter without disposing the command.
+            _da = New SQLiteDataAdapter(_Cmd)
             _ds = New DataSet
             ' Fill places the result in Tables(0). _Index then resets so reading starts at the
             ' first row.

@@ -75,6 +75,9 @@ Public Class TSQLiteTests
         Assert.Equal(2.5D, lvQuery(2))
         lvQuery.MoveNext()
         Assert.True(lvQuery.Eof)
+        lvQuery.Close()
+        lvQuery.Execute()
+        Assert.Equal("apple", lvQuery.FieldAsString("name"))
     End Sub
 
     <Fact>
@@ -115,7 +118,12 @@ Public Class TSQLiteTests
         lvConnection.ChangePassword()
         lvConnection.Connected = False
         Assert.NotEqual("SQLite format 3", Text.Encoding.ASCII.GetString(File.ReadAllBytes(Path.Combine(_Folder, "e.db")), 0, 15))
-        Assert.Equal(1, CountRows(Open("e.db", "second")))
+        Dim lvSecond = Open("e.db", "second")
+        Assert.Equal(1, CountRows(lvSecond))
         Assert.ThrowsAny(Of Exception)(Function() CountRows(Open("e.db", "first")))
+        lvSecond.Connected = False
+        lvSecond.Password = "third"
+        lvSecond.ChangePassword()
+        Assert.Equal(1, CountRows(Open("e.db", "third")))
     End Sub
 End Class
