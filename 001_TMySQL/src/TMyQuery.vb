@@ -1,587 +1,538 @@
 Imports MySql.Data.MySqlClient
 
+
 ''' <summary>
-''' Loads all character sets and their collations once, in the constructor. The list is not
-''' refreshed afterwards.
+''' Wraps one MySqlCommand together with its SQL text, its parameters and the result of the last
+''' SELECT. _Index is a forward cursor over the first result table.
 ''' </summary>
-Public Class TMyCharacterSets
-  Implements IDisposable
+Public Class TMyQuery
+    Implements IDisposable
 
-  Private _List As List(Of TMyCharacterSet) = New List(Of TMyCharacterSet)()
-  Private myQuery As TMyQuery = New TMyQuery()
-  Private disposedValue As Boolean = False
-
-  Public Sub New(ByVal AConnection As TMySession)
-    MyBase.New()
-    myQuery.Session = AConnection
-    Init()
-  End Sub
-
-  Public ReadOnly Property Count() As Integer
-    Get
-      Return _List.Count()
-    End Get
-  End Property
-  Public ReadOnly Property Items(Index As Integer) As TMyCharacterSet
-    Get
-      Return _List(Index)
-    End Get
-  End Property
-  ''' <summary>
-  ''' Exact-name lookup that returns Nothing when no character set matches, so callers must check
-  ''' the result before iterating it.
-  ''' </summary>
-  Default Public ReadOnly Property Collations(ACharacterSetName As String) As List(Of TMyCollation)
-    Get
-      Dim Index As Integer = 0
-      For Index = 0 To _List.Count - 1
-        If _List(Index).CharacterSetName = ACharacterSetName Then Return _List(Index).Collations()
-      Next
-      Return Nothing
-    End Get
-  End Property
-
-  ''' <summary>
-  ''' Builds one TMyCharacterSet per character set and attaches one TMyCollation per joined row. The
-  ''' session must already be open because the query runs from the constructor.
-  ''' </summary>
-  Private Sub Init()
-    Dim CharacterSet As TMyCharacterSet = Nothing
-    Dim Collation As TMyCollation = Nothing
-    Dim Flag As Boolean = False
-    _List.Clear()
-    myQuery.Clear()
-    myQuery.SQL.AppendLine("select")
-    myQuery.SQL.AppendLine(" s.character_set_name")
-    myQuery.SQL.AppendLine(",s.default_collate_name")
-    myQuery.SQL.AppendLine(",s.description")
-    myQuery.SQL.AppendLine(",s.maxlen")
-    myQuery.SQL.AppendLine(",a.collation_name")
-    myQuery.SQL.AppendLine(",c.id")
-    myQuery.SQL.AppendLine(",c.is_default")
-    myQuery.SQL.AppendLine(",c.is_compiled")
-    myQuery.SQL.AppendLine(",c.sortlen")
-    myQuery.SQL.AppendLine("from")
-    myQuery.SQL.AppendLine(" information_schema.character_sets s")
-    ' The outer joins keep a character set that has no applicable collation. Such a set still
-    ' produces one row, and its collation fields come back empty.
-    myQuery.SQL.AppendLine("left outer join information_schema.collation_character_set_applicability a on(s.character_set_name=a.character_set_name)")
-    myQuery.SQL.AppendLine("left outer join information_schema.collations c on(a.collation_name=c.collation_name)")
-    ' Grouping below only compares each row with the previous one. Without this ordering, rows for
-    ' one set would be split into several TMyCharacterSet objects.
-    myQuery.SQL.AppendLine("order by")
-    myQuery.SQL.AppendLine(" s.character_set_name")
-    myQuery.Execute()
-    While Not myQuery.Eof()
-      ' A new set starts whenever the name differs from the previous row. With rows utf8, utf8,
-      ' latin1 this gives two sets, with two collations and one collation.
-      If CharacterSet Is Nothing OrElse Not (CharacterSet.CharacterSetName.Equals(myQuery.FieldAsString("character_set_name"))) Then
-        CharacterSet = New TMyCharacterSet()
-        CharacterSet._CharacterSetName = myQuery.FieldAsString("character_set_name")
-        CharacterSet._DefaultCollateName = myQuery.FieldAsString("default_collate_name")
-        CharacterSet._Description = myQuery.FieldAsString("description")
-        CharacterSet._Maxlen = myQuery.FieldAsInteger("maxlen")
-        ' Flag is reset for each new set so that the set is added to _List exactly once, on its
-        ' first row, while later rows only add collations.
-        Flag = False
-      End If
-      Collation = New TMyCollation()
-      Collation._CollationName = myQuery.FieldAsString("collation_name")
-      Collation._CharacterSetName = myQuery.FieldAsString("character_set_name")
-      Collation._ID = myQuery.FieldAsInteger("id")
-      Collation._IsDefault = myQuery.FieldAsString("is_default")
-      Collation._IsCompiled = myQuery.FieldAsString("is_compiled")
-      Collation._Sortlen = myQuery.FieldAsInteger("sortlen")
-      CharacterSet._List.Add(Collation)
-      ' Adding after the collation means the set already holds at least one entry when it enters
-      ' _List.
-      If Not Flag Then
-        _List.Add(CharacterSet)
-        Flag = True
-      End If
-      myQuery.MoveNext()
-    End While
-    myQuery.Close()
-  End Sub
-
-  ' The following code was added by Visual Basic to correctly 
-  ' implement the disposable pattern.
-  Protected Overridable Sub Dispose(disposing As Boolean)
-    ' After Dispose, _List is Nothing, so Count, Items and the default property must not be used
-    ' any more.
-    If Not Me.disposedValue Then
-      myQuery.Close()
-      myQuery.Dispose()
-      _List.Clear()
-      _List = Nothing
-    End If
-    Me.disposedValue = True
-  End Sub
-
-#Region " IDisposable Support "
-  Public Sub Dispose() Implements IDisposable.Dispose
-    Dispose(True)
-    GC.SuppressFinalize(Me)
-  End Sub
+#Region "내부 변수 및 개체"
+    Private _AffectedRows As Integer = 0
+    Private _Session As TMySession
+    Private _SQL As New Text.StringBuilder
+    Private _Command As New MySqlCommand
+    Private _Eof As Boolean
+    Private _DataAdapter As MySqlDataAdapter
+    Private _DataSet As DataSet
+    Private _Index As Integer
 #End Region
 
-End Class
-
-''' <summary>
-''' Read-only view of one row of information_schema.collations. The fields are set only by the
-''' collection classes in this file.
-''' </summary>
-Public Class TMyCollation
-  Implements IDisposable
-
-  ''' <summary>
-  ''' The server reports IS_DEFAULT and IS_COMPILED as text. Only the exact, case-sensitive "Yes"
-  ''' counts as true.
-  ''' </summary>
-  Const YES_VALUE As String = "Yes"
-  Friend _CollationName As String
-  Friend _CharacterSetName As String
-  Friend _ID As Integer
-  Friend _IsDefault As String
-  Friend _IsCompiled As String
-  Friend _Sortlen As Integer
-  ''' <summary>
-  ''' Only TMyCollations sets this field, marking the server's collation_database. Collations built
-  ''' by TMyCharacterSets always leave it False.
-  ''' </summary>
-  Friend _DefaultCollation As Boolean
-  Private disposedValue As Boolean = False
-
-  Public Sub New()
-    MyBase.New()
-  End Sub
-
-  Public ReadOnly Property DefaultCollation() As Boolean
-    Get
-      Return _DefaultCollation
-    End Get
-  End Property
-
-  Public ReadOnly Property CollationName() As String
-    Get
-      Return _CollationName
-    End Get
-  End Property
-
-  Public ReadOnly Property CharacterSetName() As String
-    Get
-      Return _CharacterSetName
-    End Get
-  End Property
-
-  Public ReadOnly Property ID() As Integer
-    Get
-      Return _ID
-    End Get
-  End Property
-
-  Public ReadOnly Property IsDefault() As Boolean
-    Get
-      Return _IsDefault.Equals(YES_VALUE)
-    End Get
-  End Property
-
-  Public ReadOnly Property IsCompiled() As Boolean
-    Get
-      Return _IsCompiled.Equals(YES_VALUE)
-    End Get
-  End Property
-
-  Public ReadOnly Property SortLen() As Integer
-    Get
-      Return _Sortlen
-    End Get
-  End Property
-
-  ' The following code was added by Visual Basic to correctly 
-  ' implement the disposable pattern.
-  Protected Overridable Sub Dispose(disposing As Boolean)
-    If Not Me.disposedValue Then
-    End If
-    Me.disposedValue = True
-  End Sub
-
-#Region " IDisposable Support "
-  Public Sub Dispose() Implements IDisposable.Dispose
-    Dispose(True)
-    GC.SuppressFinalize(Me)
-  End Sub
+#Region "Property : 커맨드"
+    Public ReadOnly Property Command() As MySqlCommand
+        Get
+            Return _Command
+        End Get
+    End Property
 #End Region
 
-End Class
-
-''' <summary>
-''' Flat list of all server collations ordered by name, loaded once in the constructor, plus the
-''' server defaults read just before.
-''' </summary>
-Public Class TMyCollations
-  Implements IDisposable
-
-  Private _List As List(Of TMyCollation) = New List(Of TMyCollation)()
-  Private myQuery As TMyQuery = New TMyQuery()
-  Private _DefaultCharSet As String
-  Private _DefaultCollation As String
-  Private disposedValue As Boolean = False
-
-  Public Sub New(ByVal AConnection As TMySession)
-    MyBase.New()
-    myQuery.Session = AConnection
-    Init()
-  End Sub
-
-  ''' <summary>
-  ''' Ordinal, case-sensitive match on the collation name. Returns String.Empty, not Nothing, when
-  ''' no collation matches.
-  ''' </summary>
-  Public Function GetCharacterSetName(ByVal ACollation As String) As String
-    For Each Collation As TMyCollation In _List
-      If Collation.CollationName.Equals(ACollation) Then
-        Return (Collation.CharacterSetName)
-      End If
-    Next
-    Return String.Empty
-  End Function
-
-  Public ReadOnly Property Count() As Integer
-    Get
-      Return _List.Count
-    End Get
-  End Property
-
-  Default Public ReadOnly Property Items(Index As Integer) As TMyCollation
-    Get
-      Return _List(Index)
-    End Get
-  End Property
-
-  ''' <summary>
-  ''' SHOW VARIABLES returns Variable_name and Value columns, so only "value" is read. If the
-  ''' variable is missing, the field stays Nothing.
-  ''' </summary>
-  Private Sub SetDefaultCharset()
-    myQuery.Clear()
-    myQuery.SQL.Append("show global variables like 'character_set_database'")
-    myQuery.Execute()
-    If Not myQuery.Eof() Then _DefaultCharSet = myQuery.FieldAsString("value")
-    myQuery.Close()
-  End Sub
-
-  Private Sub SetDefaultCollation()
-    myQuery.Clear()
-    myQuery.SQL.Append("show global variables like 'collation_database'")
-    myQuery.Execute()
-    If Not myQuery.Eof() Then _DefaultCollation = myQuery.FieldAsString("value")
-    myQuery.Close()
-  End Sub
-
-  Private Sub Init()
-    _List.Clear()
-    SetDefaultCharset()
-    SetDefaultCollation()
-    myQuery.Clear()
-    myQuery.SQL.AppendLine("select")
-    myQuery.SQL.AppendLine(" COLLATION_NAME")
-    myQuery.SQL.AppendLine(",CHARACTER_SET_NAME")
-    myQuery.SQL.AppendLine(",ID")
-    myQuery.SQL.AppendLine(",IS_DEFAULT")
-    myQuery.SQL.AppendLine(",IS_COMPILED")
-    myQuery.SQL.AppendLine(",SORTLEN")
-    myQuery.SQL.AppendLine("from")
-    myQuery.SQL.AppendLine(" information_schema.collations")
-    myQuery.SQL.AppendLine("order by")
-    myQuery.SQL.AppendLine(" COLLATION_NAME")
-    myQuery.Execute()
-    While Not myQuery.Eof()
-      Dim Collation As TMyCollation = New TMyCollation()
-      Collation._CollationName = myQuery.FieldAsString("collation_name")
-      ' If collation_database was not found, _DefaultCollation is Nothing, Equals returns False,
-      ' and no collation is flagged as default.
-      Collation._DefaultCollation = Collation._CollationName.Equals(_DefaultCollation)
-      Collation._CharacterSetName = myQuery.FieldAsString("character_set_name")
-      Collation._ID = myQuery.FieldAsInteger("id")
-      Collation._IsDefault = myQuery.FieldAsString("is_default")
-      Collation._IsCompiled = myQuery.FieldAsString("is_compiled")
-      Collation._Sortlen = myQuery.FieldAsInteger("sortlen")
-      _List.Add(Collation)
-      myQuery.MoveNext()
-    End While
-    myQuery.Close()
-  End Sub
-
-  ' The following code was added by Visual Basic to correctly 
-  ' implement the disposable pattern.
-  Protected Overridable Sub Dispose(disposing As Boolean)
-    If Not Me.disposedValue Then
-      myQuery.Close()
-      myQuery.Dispose()
-    End If
-    Me.disposedValue = True
-  End Sub
-
-#Region " IDisposable Support "
-  Public Sub Dispose() Implements IDisposable.Dispose
-    Dispose(True)
-    GC.SuppressFinalize(Me)
-  End Sub
+#Region "SQL문의 변수를 해제"
+    ''' <summary>
+    ''' Driver errors, such as an unknown name or index, are rethrown as EMySQLQueryException.
+    ''' </summary>
+    Public Sub DeleteVariable(ByVal AVariableName As String)
+        Try
+            _Command.Parameters.RemoveAt(AVariableName)
+        Catch ex As Exception
+            Throw New EMySQLQueryException(ex.Message, ex)
+        End Try
+    End Sub
 #End Region
 
-End Class
+#Region "SQL문의 변수를 해제"
+    Public Sub DeleteVariable(ByVal AIndex As Integer)
+        Try
+            _Command.Parameters.RemoveAt(AIndex)
+        Catch ex As Exception
+            Throw New EMySQLQueryException(ex.Message, ex)
+        End Try
+    End Sub
+#End Region
 
-''' <summary>
-''' Pairs an upper-case MySQL type name with its broad category.
-''' </summary>
-Public Class TMyColumnType
+#Region "SQL문의 모든 변수를 해제"
+    Public Sub DeleteVariables()
+        Try
+            _Command.Parameters.Clear()
+        Catch ex As Exception
+            Throw New EMySQLQueryException(ex.Message, ex)
+        End Try
+    End Sub
+#End Region
 
-  Private _ColumnTypeName As String
-  Private _ColumnType As TMyColumnType.TColumnType
+#Region "SQL문의 변수를 선언"
+    ''' <summary>
+    ''' Declares the parameter as Decimal with no value. Give it a value with SetVariable before
+    ''' Execute.
+    ''' </summary>
+    Public Sub DeclareVariable(ByVal AVariableName As String)
+        Try
+            Dim lvParameter As New MySqlParameter(AVariableName, MySqlDbType.Decimal)
+            _Command.Parameters.Add(lvParameter)
+        Catch ex As Exception
+            Throw New EMySQLQueryException(ex.Message, ex)
+        End Try
+    End Sub
+#End Region
 
-  Public Sub New(ByVal AName As String, ByVal AType As TMyColumnType.TColumnType)
-    _ColumnTypeName = AName
-    _ColumnType = AType
-  End Sub
+#Region "SQL문의 변수에 값을 대입"
+    Public Sub SetVariable(ByVal AVariableName As String, ByVal AValue As Object)
+        Try
+            ' The name must already be declared. Otherwise the lookup fails and is rethrown as
+            ' EMySQLQueryException.
+            _Command.Parameters(AVariableName).Value = AValue
+        Catch ex As Exception
+            Throw New EMySQLQueryException(ex.Message, ex)
+        End Try
+    End Sub
 
-  Public ReadOnly Property ColumnTypeName() As String
-    Get
-      Return _ColumnTypeName
-    End Get
-  End Property
+    Public Sub SetVariable(ByVal AIndex As Integer, ByVal AValue As Object)
+        Try
+            _Command.Parameters(AIndex).Value = AValue
+        Catch ex As Exception
+            Throw New EMySQLQueryException(ex.Message, ex)
+        End Try
+    End Sub
+#End Region
 
-  Public ReadOnly Property ColumnType() As TMyColumnType.TColumnType
-    Get
-      Return _ColumnType
-    End Get
-  End Property
+#Region "SQL문의 변수를 선언하고 값을 지정"
+    Public Sub DeclareAndSet(ByVal AVariableName As String, ByVal AValue As Object)
+        Try
+            ' Unlike DeclareVariable, the parameter type is taken from AValue.
+            _Command.Parameters.AddWithValue(AVariableName, AValue)
+        Catch ex As Exception
+            Throw New EMySQLQueryException(ex.Message, ex)
+        End Try
+    End Sub
+#End Region
 
-  Public Enum TColumnType
-    dtNumeric
-    dtDateTime
-    dtString
-    dtSpatial
-  End Enum
+#Region "SQL문"
+    Public ReadOnly Property SQL() As Text.StringBuilder
+        Get
+            Return _SQL
+        End Get
+    End Property
 
-End Class
+#Region "쿼리를 닫습니다."
+    Public Sub Close()
+        Try
+            ' Releases the last SELECT result. TMyServerInfo.Refresh calls this before it runs
+            ' again, so the previous DataSet and adapter are disposed.
+            If _DataSet IsNot Nothing Then
+                _DataSet.Dispose()
+            End If
+            If _DataAdapter IsNot Nothing Then
+                _DataAdapter.Dispose()
+            End If
+        Catch ex As Exception
+            Throw New EMySQLQueryException(ex.Message, ex)
+        End Try
+    End Sub
+#End Region
 
-''' <summary>
-''' Fixed catalogue of MySQL column type names. It needs no server connection.
-''' </summary>
-Public Class TMyColumnTypes
-  Implements IDisposable
+#Region "쿼리를 초기화 합니다."
+    Public Sub Clear()
+        Try
+            ' Resets only the text and the parameters. The last result stays readable until Close
+            ' is called.
+            _SQL.Length = 0
+            DeleteVariables()
+            _Command.CommandText = String.Empty
+        Catch ex As Exception
+            Throw New EMySQLQueryException(ex.Message, ex)
+        End Try
+    End Sub
+#End Region
 
-  Private _List As List(Of TMyColumnType)
-  Private disposedValue As Boolean
+#Region "DataSet을 반환"
+    Public ReadOnly Property DataSet() As DataSet
+        Get
+            Return _DataSet
+        End Get
+    End Property
+#End Region
 
-  ''' <summary>
-  ''' The Init order fixes the Items indexes: 12 numeric types at 0-11, 5 date and time types at
-  ''' 12-16, 14 string types at 17-30, and 8 spatial types at 31-38, for a Count of 39.
-  ''' </summary>
-  Public Sub New()
-    MyBase.New()
-    _List = New List(Of TMyColumnType)()
-    disposedValue = False
-    ' Init the Lists
-    InitNumeric()
-    InitDateTime()
-    InitString()
-    InitSpatial()
-  End Sub
+#Region "SQL 문 실행후 DataSet에 들어있는 내용을 텍스트로 변환"
+    Public Enum TColSeparator
+        csComma
+        csTab
+    End Enum
 
-  Public ReadOnly Property Count() As Integer
-    Get
-      Return _List.Count()
-    End Get
-  End Property
-  ''' <summary>
-  ''' Name matching is ordinal and case-sensitive, so "INT" is found but "int" is not.
-  ''' </summary>
-  Public ReadOnly Property DataType(ADataTypeName As String) As TMyColumnType.TColumnType
-    Get
-      Dim Index As Integer = 0
-      For Index = 0 To _List.Count() - 1
-        If _List(Index).ColumnTypeName.Equals(ADataTypeName) Then Return _List(Index).ColumnType()
-      Next
-      ' Any unknown or differently cased name is reported as numeric rather than raising an error.
-      Return TMyColumnType.TColumnType.dtNumeric
-    End Get
-  End Property
-  Public ReadOnly Property Items(Index As Integer) As TMyColumnType
-    Get
-      Return _List(Index)
-    End Get
-  End Property
-  ' HELFER Funktionen
-  Default Public ReadOnly Property DataLength(AColumn As TMyTableColumn) As String
-    Get
-      ' Returns the text between the first "(" and the following ")". For example, "varchar(255)"
-      ' gives "255", "decimal(10,2)" gives "10,2", and "int" gives String.Empty. A "(" without a
-      ' later ")" also gives String.Empty.
-      If AColumn.ColumnType().Contains("(") = True Then
-        Dim HelpArray() As String = AColumn.ColumnType().Split("("c)
-        Dim HelpString As String = HelpArray(1)
-        If HelpString.Contains(")") = True Then
-          Dim HelpArray2() As String = HelpString.Split(")"c)
-          Return HelpArray2(0)
+    ''' <summary>
+    ''' Renders the first table of the last SELECT as text: a header row from the column captions,
+    ''' then one line per row, each ending with a line break.
+    ''' </summary>
+    Default Public ReadOnly Property DataSetText(ByVal AColSeparator As TColSeparator) As String
+        Get
+            Dim lvRowString As New Text.StringBuilder
+            Dim lvString As New Text.StringBuilder
+            Dim lvColumnString As String
+            If _DataSet Is Nothing Then Return String.Empty
+            Dim lvDataTable = _DataSet.Tables(0)
+            Dim lvFieldCount As Integer = lvDataTable.Columns.Count
+            Dim lvLastIndex As Integer = lvFieldCount - 1
+
+            If lvDataTable Is Nothing Then
+                Return String.Empty
+            End If
+
+            For i As Integer = 0 To lvFieldCount - 1
+                lvColumnString = lvDataTable.Columns(i).Caption
+                If AColSeparator = TColSeparator.csComma Then
+                    ' CSV quoting: a caption is quoted when it contains a quote, comma, CR or LF,
+                    ' or when it starts or ends with a space or tab.
+                    If lvColumnString.IndexOf(""""c) > -1 OrElse lvColumnString.IndexOf(","c) > -1 _
+                    OrElse lvColumnString.IndexOf(vbCr) > -1 OrElse lvColumnString.IndexOf(vbLf) > -1 _
+                    OrElse lvColumnString.StartsWith(" ") OrElse lvColumnString.StartsWith(vbTab) _
+                    OrElse lvColumnString.EndsWith(" ") OrElse lvColumnString.EndsWith(vbTab) Then
+                        If lvColumnString.IndexOf(""""c) > -1 Then
+                            ' Inner quotes are doubled before wrapping, so say "hi" becomes "say
+                            ' ""hi""".
+                            lvColumnString = lvColumnString.Replace("""", """""")
+                        End If
+                        lvColumnString = """" & lvColumnString & """"
+                    End If
+
+                    lvRowString.Append(lvColumnString)
+                    If lvLastIndex > i Then
+                        lvRowString.Append(","c)
+                    End If
+                Else
+                    ' Tab mode writes the text as it is, with no quoting or escaping.
+                    lvRowString.Append(lvColumnString)
+                    If lvLastIndex > i Then
+                        lvRowString.Append(vbTab)
+                    End If
+                End If
+            Next
+
+            lvString.Append(lvRowString.ToString)
+            lvString.AppendLine()
+
+            For Each lvRow As DataRow In lvDataTable.Rows
+                ' The row builder is reused. Resetting its length stops the header or the previous
+                ' row from leaking into this one.
+                lvRowString.Length = 0
+                Dim lvFieldString As String
+                For i As Integer = 0 To lvFieldCount - 1
+                    ' A NULL field becomes an empty string.
+                    lvFieldString = lvRow(i).ToString
+                    If AColSeparator = TColSeparator.csComma Then
+                        If lvFieldString.IndexOf(""""c) > -1 OrElse lvFieldString.IndexOf(","c) > -1 _
+                        OrElse lvFieldString.IndexOf(vbCr) > -1 OrElse lvFieldString.IndexOf(vbLf) > -1 _
+                        OrElse lvFieldString.StartsWith(" ") OrElse lvFieldString.StartsWith(vbTab) _
+                        OrElse lvFieldString.EndsWith(" ") OrElse lvFieldString.EndsWith(vbTab) Then
+                            If lvFieldString.IndexOf(""""c) > -1 Then
+                                lvFieldString = lvFieldString.Replace("""", """""")
+                            End If
+                            lvFieldString = """" & lvFieldString & """"
+                        End If
+
+                        lvRowString.Append(lvFieldString)
+                        If lvLastIndex > i Then
+                            lvRowString.Append(","c)
+                        End If
+                    Else
+                        lvRowString.Append(lvFieldString)
+                        If lvLastIndex > i Then
+                            lvRowString.Append(vbTab)
+                        End If
+                    End If
+                Next
+                lvString.AppendLine(lvRowString.ToString)
+            Next
+            Return lvString.ToString
+        End Get
+    End Property
+#End Region
+
+#End Region
+
+#Region "SQL을 실행할 커넥션을 지정"
+    ''' <summary>
+    ''' Must be assigned before Execute.
+    ''' </summary>
+    Public Property Session() As TMySession
+        Get
+            Return _Session
+        End Get
+        Set(ByVal value As TMySession)
+            _Session = value
+            ' Binds the command to the session's connection, so a Nothing value throws here.
+            _Command.Connection = value.Connection
+        End Set
+    End Property
+#End Region
+
+#Region "SQL문을 실행"
+    ''' <summary>
+    ''' Opens the session if needed, then routes by the leading keyword. SELECT, SHOW and EXPLAIN
+    ''' fill a DataSet. INSERT, UPDATE, DELETE and REPLACE run in their own committed transaction.
+    ''' Everything else runs as a plain non-query.
+    ''' </summary>
+    Public Sub Execute()
+        Try
+            _Command.CommandType = CommandType.Text
+            If Not _Session.Connected Then
+                _Session.Connected = True
+            End If
+            ' Reset first so that a failed run reports zero rows instead of the previous count.
+            _AffectedRows = 0   '영향받은 레코드수 카운터 초기화
+            If SQLType = TSQLType.stSelect Then
+                ExecuteSelect()
+            ElseIf IsDML() Then
+                ExecSQLWithTransaction()
+            Else
+                ExecSQL()
+            End If
+        Catch ex As Exception
+            ' The inner helpers already wrap their own errors, so the caller's InnerException may
+            ' itself be an EMySQLQueryException.
+            Throw New EMySQLQueryException(ex.Message, ex)
+        End Try
+    End Sub
+
+    Private ReadOnly Property IsDML() As Boolean
+        Get
+            Dim lvSQLType As TSQLType = SQLType
+            Return (lvSQLType = TSQLType.stInsert OrElse lvSQLType = TSQLType.stUpdate _
+                    OrElse lvSQLType = TSQLType.stDelete OrElse lvSQLType = TSQLType.stReplace)
+        End Get
+    End Property
+
+    Private Sub ExecSQLWithTransaction()
+        ' The transaction covers this single statement only and is committed at once. On failure
+        ' it is rolled back before the error is rethrown.
+        Dim lvTransaction As MySqlTransaction = _Session.Connection.BeginTransaction
+        Try
+            _Command.CommandText = _SQL.ToString
+            _Command.Transaction = lvTransaction
+            _AffectedRows = _Command.ExecuteNonQuery
+            lvTransaction.Commit()
+        Catch ex As Exception
+            lvTransaction.Rollback()
+            Throw New EMySQLQueryException(ex.Message, ex)
+        End Try
+    End Sub
+
+    Private Sub ExecSQL()
+        Try
+            _Command.CommandText = _SQL.ToString
+            _AffectedRows = _Command.ExecuteNonQuery
+        Catch ex As Exception
+            Throw New EMySQLQueryException(ex.Message, ex)
+        End Try
+    End Sub
+#End Region
+
+#Region "SELECT문을 실행"
+    Private Sub ExecuteSelect()
+        Try
+            _Command.CommandText = SQL.ToString
+            ' A new adapter and DataSet are created on each run. Only the first table is used for
+            ' counts and field reads.
+            _DataAdapter = New MySqlDataAdapter
+            _DataAdapter.SelectCommand = _Command
+            _DataSet = New DataSet
+            _DataAdapter.Fill(_DataSet)
+            ' For a SELECT, AffectedRows is the number of rows fetched, not the number of rows
+            ' changed.
+            _AffectedRows = _DataSet.Tables(0).Rows.Count
+            ' Rewinds the cursor so reading starts at the first row.
+            _Index = 0
+        Catch ex As Exception
+            Throw New EMySQLQueryException(ex.Message, ex)
+        End Try
+
+    End Sub
+#End Region
+
+#Region "레코드셋의 끝을 만났는지 알려줌"
+    Public ReadOnly Property Eof() As Boolean
+        Get
+            ' True at once when the result has no rows. Needs a prior SELECT, because _DataSet is
+            ' Nothing before one has run.
+            Return _Index >= _DataSet.Tables(0).Rows.Count
+        End Get
+    End Property
+#End Region
+
+#Region "레코드셋의 다음 레코드로 이동"
+    Public Sub MoveNext()
+        ' There is no bound check. Reading a field after Eof turns true throws.
+        _Index += 1
+    End Sub
+#End Region
+
+#Region "현재 레코드의 필드값을 구해옴"
+    Public ReadOnly Property FieldAsDecimal(ByVal AFieldName As String) As Decimal
+        Get
+            ' There is no fallback here. The text is converted to Decimal implicitly, so NULL or
+            ' non-numeric text throws.
+            Return _DataSet.Tables(0).Rows(_Index).Item(AFieldName).ToString
+        End Get
+    End Property
+
+    Public ReadOnly Property FieldAsDecimal(ByVal AFieldIndex As Integer) As Decimal
+        Get
+            Return _DataSet.Tables(0).Rows(_Index).Item(AFieldIndex).ToString
+        End Get
+    End Property
+
+    Public ReadOnly Property FieldAsString(ByVal AFieldName As String) As String
+        Get
+            ' NULL reads as an empty string.
+            Return _DataSet.Tables(0).Rows(_Index).Item(AFieldName).ToString
+        End Get
+    End Property
+
+    Public ReadOnly Property FieldAsString(ByVal AFieldIndex As Integer) As String
+        Get
+            Return _DataSet.Tables(0).Rows(_Index).Item(AFieldIndex).ToString
+        End Get
+    End Property
+
+    Public ReadOnly Property FieldAsDateTime(ByVal AFieldName As String) As DateTime
+        Get
+            Try
+                ' Parsed with the current culture. NULL or unparsable text gives
+                ' DateTime.MinValue.
+                Return DateTime.Parse(_DataSet.Tables(0).Rows(_Index).Item(AFieldName).ToString)
+            Catch ex As Exception
+                Return DateTime.MinValue
+            End Try
+        End Get
+    End Property
+
+    Public ReadOnly Property FieldAsDateTime(ByVal AFieldIndex As Integer) As DateTime
+        Get
+            Try
+                Return DateTime.Parse(_DataSet.Tables(0).Rows(_Index).Item(AFieldIndex).ToString)
+            Catch ex As Exception
+                Return DateTime.MinValue
+            End Try
+        End Get
+    End Property
+
+    Public ReadOnly Property FieldAsInteger(ByVal AFieldName As String) As Integer
+        Get
+            Try
+                ' The string is converted with VB rules, so "3.7" gives 4 and "2.5" gives 2. NULL,
+                ' non-numeric or out-of-range text gives 0.
+                Return CType(_DataSet.Tables(0).Rows(_Index).Item(AFieldName).ToString, Integer)
+            Catch
+                Return 0
+            End Try
+        End Get
+    End Property
+
+    Public ReadOnly Property FieldAsInteger(ByVal AFieldIndex As Integer) As Integer
+        Get
+            Try
+                Return CType(_DataSet.Tables(0).Rows(_Index).Item(AFieldIndex).ToString, Integer)
+            Catch
+                Return 0
+            End Try
+        End Get
+    End Property
+#End Region
+
+#Region "SQL문장의 타입"
+    Public Enum TSQLType
+        stSelect = 1
+        stInsert = 2
+        stUpdate = 3
+        stDelete = 4
+        stReplace = 5
+        stCreate = 6
+        stAlter = 7
+        stDrop = 8
+        stTruncate = 9
+        stEtc = 10
+    End Enum
+#End Region
+
+#Region "SQL문장 문자열로부터 SQL문장의 타입을 조사"
+    ''' <summary>
+    ''' Classifies by the leading keyword only, after trimming and upper-casing, so "  select 1"
+    ''' gives stSelect. Text that starts with a comment, a bracket or any other keyword gives stEtc
+    ''' and runs as a non-query.
+    ''' </summary>
+    Public Function GetSQLType(ASQL As String) As TSQLType
+        Dim lvPlainSQL = ASQL.Trim.ToUpper
+
+        If lvPlainSQL.Length >= 8 AndAlso lvPlainSQL.Substring(0, 8).Equals("TRUNCATE") Then
+            Return TSQLType.stTruncate
+        ElseIf lvPlainSQL.Length >= 7 AndAlso lvPlainSQL.Substring(0, 7).Equals("REPLACE") Then
+            Return TSQLType.stReplace
+        ElseIf lvPlainSQL.Length >= 7 AndAlso lvPlainSQL.Substring(0, 7).Equals("EXPLAIN") Then
+            Return TSQLType.stSelect
+        ElseIf lvPlainSQL.Length >= 6 AndAlso lvPlainSQL.Substring(0, 6).Equals("SELECT") Then
+            Return TSQLType.stSelect
+        ElseIf lvPlainSQL.Length >= 6 AndAlso lvPlainSQL.Substring(0, 6).Equals("INSERT") Then
+            Return TSQLType.stInsert
+        ElseIf lvPlainSQL.Length >= 6 AndAlso lvPlainSQL.Substring(0, 6).Equals("UPDATE") Then
+            Return TSQLType.stUpdate
+        ElseIf lvPlainSQL.Length >= 6 AndAlso lvPlainSQL.Substring(0, 6).Equals("DELETE") Then
+            Return TSQLType.stDelete
+        ElseIf lvPlainSQL.Length >= 6 AndAlso lvPlainSQL.Substring(0, 6).Equals("CREATE") Then
+            Return TSQLType.stCreate
+        ElseIf lvPlainSQL.Length >= 5 AndAlso lvPlainSQL.Substring(0, 5).Equals("ALTER") Then
+            Return TSQLType.stAlter
+        ElseIf lvPlainSQL.Length >= 4 AndAlso lvPlainSQL.Substring(0, 4).Equals("SHOW") Then
+            Return TSQLType.stSelect
+        ElseIf lvPlainSQL.Length >= 4 AndAlso lvPlainSQL.Substring(0, 4).Equals("DROP") Then
+            Return TSQLType.stDrop
+        Else
+            Return TSQLType.stEtc
         End If
-      End If
-      Return String.Empty
-    End Get
-  End Property
-
-  Private Sub InitNumeric()
-    Dim NewColumnType As TMyColumnType = Nothing
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("TINYINT", TMyColumnType.TColumnType.dtNumeric)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("SMALLINT", TMyColumnType.TColumnType.dtNumeric)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("MEDIUMINT", TMyColumnType.TColumnType.dtNumeric)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("INT", TMyColumnType.TColumnType.dtNumeric)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("BIGINT", TMyColumnType.TColumnType.dtNumeric)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("DECIMAL", TMyColumnType.TColumnType.dtNumeric)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("FLOAT", TMyColumnType.TColumnType.dtNumeric)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("DOUBLE", TMyColumnType.TColumnType.dtNumeric)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("REAL", TMyColumnType.TColumnType.dtNumeric)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("BIT", TMyColumnType.TColumnType.dtNumeric)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("BOOLEAN", TMyColumnType.TColumnType.dtNumeric)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("SERIAL", TMyColumnType.TColumnType.dtNumeric)
-    _List.Add(NewColumnType)
-  End Sub
-
-  Private Sub InitDateTime()
-    Dim NewColumnType As TMyColumnType = Nothing
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("DATE", TMyColumnType.TColumnType.dtDateTime)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("DATETIME", TMyColumnType.TColumnType.dtDateTime)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("TIMESTAMP", TMyColumnType.TColumnType.dtDateTime)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("TIME", TMyColumnType.TColumnType.dtDateTime)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("YEAR", TMyColumnType.TColumnType.dtDateTime)
-    _List.Add(NewColumnType)
-  End Sub
-
-  Private Sub InitString()
-    Dim NewColumnType As TMyColumnType = Nothing
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("CHAR", TMyColumnType.TColumnType.dtString)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("VARCHAR", TMyColumnType.TColumnType.dtString)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("TINYTEXT", TMyColumnType.TColumnType.dtString)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("TEXT", TMyColumnType.TColumnType.dtString)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("MEDIUMTEXT", TMyColumnType.TColumnType.dtString)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("LONGTEXT", TMyColumnType.TColumnType.dtString)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("BINARY", TMyColumnType.TColumnType.dtString)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("VARBINARY", TMyColumnType.TColumnType.dtString)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("TINYBLOB", TMyColumnType.TColumnType.dtString)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("MEDIUMBLOB", TMyColumnType.TColumnType.dtString)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("BLOB", TMyColumnType.TColumnType.dtString)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("LONGBLOB", TMyColumnType.TColumnType.dtString)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("ENUM", TMyColumnType.TColumnType.dtString)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("SET", TMyColumnType.TColumnType.dtString)
-    _List.Add(NewColumnType)
-  End Sub
-
-  Private Sub InitSpatial()
-    Dim NewColumnType As TMyColumnType = Nothing
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("GEOMETRY", TMyColumnType.TColumnType.dtSpatial)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("POINT", TMyColumnType.TColumnType.dtSpatial)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("LINESTRING", TMyColumnType.TColumnType.dtSpatial)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("POLYGON", TMyColumnType.TColumnType.dtSpatial)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("MULTIPOINT", TMyColumnType.TColumnType.dtSpatial)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("MULTILINESTRING", TMyColumnType.TColumnType.dtSpatial)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("MULTIPOLYGON", TMyColumnType.TColumnType.dtSpatial)
-    _List.Add(NewColumnType)
-    ' -----------------------------------------------------------------
-    NewColumnType = New TMyColumnType("GEOMETRYCOLLECTION", TMyColumnType.TColumnType.dtSpatial)
-    _List.Add(NewColumnType)
-  End Sub
-
-  ' The following code was added by Visual Basic to correctly 
-  ' implement the disposable pattern.
-  Protected Overridable Sub Dispose(disposing As Boolean)
-    ' After Dispose, _List is Nothing and every member that reads it throws.
-    If Not Me.disposedValue Then
-      _List.Clear()
-      _List = Nothing
-    End If
-    Me.disposedValue = True
-  End Sub
-
-#Region " IDisposable Support "
-  ' Do not change or add Overridable to these methods.
-  ' Put cleanup code in Dispose(ByVal disposing As Boolean).
-  Public Sub Dispose() Implements IDisposable.Dispose
-    Dispose(True)
-    GC.SuppressFinalize(Me)
-  End Sub
+    End Function
 #End Region
+
+#Region "SQL문장의 타입"
+    ''' <summary>
+    ''' Recomputed from the current SQL text on every read.
+    ''' </summary>
+    Public ReadOnly Property SQLType() As TSQLType
+        Get
+            Return GetSQLType(_SQL.ToString)
+        End Get
+    End Property
+#End Region
+
+#Region "SQL문장의 실행결과 영향을 받은 레코드수"
+    Public ReadOnly Property AffectedRows() As Integer
+        Get
+            Return _AffectedRows
+        End Get
+    End Property
+#End Region
+
+#Region "IDisposable Support"
+    Private disposedValue As Boolean = False        ' 중복 호출을 검색하려면
+
+    ' IDisposable
+    Protected Overridable Sub Dispose(disposing As Boolean)
+        ' Also disposes the command, so the query cannot run again after Dispose.
+        If Not Me.disposedValue Then
+            If _DataSet IsNot Nothing Then
+                _DataSet.Dispose()
+            End If
+            If _DataAdapter IsNot Nothing Then
+                _DataAdapter.Dispose()
+            End If
+            _Command.Dispose()
+        End If
+        Me.disposedValue = True
+    End Sub
+
+    ' Visual Basic에서 삭제 가능한 패턴을 올바르게 구현하기 위해 추가된 코드입니다.
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ' 이 코드를 변경하지 마십시오. 위의 Dispose(disposing As Boolean)에 정리 코드를 입력하십시오.
+        Dispose(True)
+        GC.SuppressFinalize(Me)
+    End Sub
+#End Region
+
 
 End Class
