@@ -109,7 +109,7 @@ Public Class TMyDatabaseList
 
   Private _Conn As TMySession
   Private _List As List(Of TMyDatabase) = New List(Of TMyDatabase)()
-  Private _SQL As TMyQuery = New TMyQuery()
+  Private _MyQuery As TMyQuery = New TMyQuery()
   Private disposedValue As Boolean = False
 
   Public ReadOnly Property HostName() As String
@@ -133,7 +133,7 @@ Public Class TMyDatabaseList
   Public Sub New(ByVal AConnection As TMySession)
     MyBase.New()
     _Conn = AConnection
-    _SQL.Session = AConnection
+    _MyQuery.Session = AConnection
     Refresh()
   End Sub
 
@@ -142,20 +142,20 @@ Public Class TMyDatabaseList
   ''' still empty.
   ''' </summary>
   Private Sub Refresh()
-    _SQL.Clear()
-    _SQL.SQL.AppendLine("SELECT")
-    _SQL.SQL.AppendLine(" SCHEMA_NAME")
-    _SQL.SQL.AppendLine("FROM")
-    _SQL.SQL.AppendLine(" information_schema.SCHEMATA")
-    _SQL.SQL.AppendLine("ORDER BY")
-    _SQL.SQL.AppendLine(" SCHEMA_NAME")
-    _SQL.Execute()
-    While Not _SQL.Eof()
-      ' Passing Me lets each database reach _SQL and _Conn through the Friend properties.
-      _List.Add(New TMyDatabase(Me, _SQL.FieldAsString("SCHEMA_NAME")))
-      _SQL.MoveNext()
+    _MyQuery.Clear()
+    _MyQuery.SQL.AppendLine("SELECT")
+    _MyQuery.SQL.AppendLine(" SCHEMA_NAME")
+    _MyQuery.SQL.AppendLine("FROM")
+    _MyQuery.SQL.AppendLine(" information_schema.SCHEMATA")
+    _MyQuery.SQL.AppendLine("ORDER BY")
+    _MyQuery.SQL.AppendLine(" SCHEMA_NAME")
+    _MyQuery.Execute()
+    While Not _MyQuery.Eof()
+      ' Passing Me lets each database reach _MyQuery and _Conn through the Friend properties.
+      _List.Add(New TMyDatabase(Me, _MyQuery.FieldAsString("SCHEMA_NAME")))
+      _MyQuery.MoveNext()
     End While
-    _SQL.Close()
+    _MyQuery.Close()
   End Sub
 
   '*********************************************************************************************
@@ -163,7 +163,7 @@ Public Class TMyDatabaseList
   '*********************************************************************************************
   Friend ReadOnly Property MyQuery() As TMyQuery
     Get
-      Return _SQL
+      Return _MyQuery
     End Get
   End Property
 

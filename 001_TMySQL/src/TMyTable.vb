@@ -3,7 +3,7 @@ Public Class TMyTable
     Inherits TCustomMyObject
     Implements IHasColumns
 
-#Region "IHasValue"
+#Region "行数と列の削除"
     ''<summary>テーブルの列を削除します．</summary>
     Public Sub DropColumn(ByVal AColumnName As String)
         ' The column name has each backtick doubled so it stays one quoted identifier. Schema and
@@ -324,7 +324,7 @@ Public Class TMyTable
     End Property
 #End Region
 
-#Region ""
+#Region "データの処理"
     Public Sub RefreshColumn() Implements IHasColumns.RefreshColumn
         Me._Columns.Refresh()
     End Sub
@@ -477,7 +477,7 @@ Public Class TMyTable
     End Sub
 #End Region
 
-#Region "ケミカルショップ"
+#Region "抽出条件とカーディナリティ"
     ''' <summary>
     ''' This is raw SQL that RefreshData appends after "where 1=1".
     ''' </summary>

@@ -3,7 +3,7 @@ Public Class TMyView
     Inherits TCustomMyObject
     Implements IHasColumns
 
-#Region "IHasValue"
+#Region "行数"
     ''<summary>テーブルの行数を返します．</summary>
     Public Function GetRowCount() As Integer Implements IHasColumns.GetRowCount
         ' Any result left open by RefreshData or another call is closed first, since every method
@@ -229,7 +229,7 @@ Public Class TMyView
     End Property
 #End Region
 
-#Region "IHasDataTable"
+#Region "データの処理"
     Public Sub RefreshColumn() Implements IHasColumns.RefreshColumn
         Me._Columns.Refresh()
     End Sub
@@ -316,7 +316,7 @@ Public Class TMyView
     End Sub
 #End Region
 
-#Region "定義情報情報の処理"
+#Region "定義情報の処理"
     Public Sub RefreshDefinition() Implements IHasColumns.RefreshDefinition
         Me.MyQuery.Clear()
         Me.MyQuery.SQL.AppendLine("SELECT")
@@ -360,7 +360,7 @@ Public Class TMyView
     End Sub
 #End Region
 
-#Region "ケミカルショップ"
+#Region "抽出条件とカーディナリティ"
     Private _Conditions As String = String.Empty
     Public Property Conditions As String Implements IHasColumns.Conditions
         Get
