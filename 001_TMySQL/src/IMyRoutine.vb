@@ -403,7 +403,7 @@ Public Class TMyFunction
         Dim msResult As String = String.Empty
 
         For intC As Integer = 0 To _Arguments.Count - 1
-            '最後のammp_returnsを含んではならない
+            '最後のRETURNSを含んではならない
             If _Arguments(intC).ParameterMode = "RETURNS" Then Continue For
 
             ' Testing the length rather than the index keeps a leading comma out of the list,

@@ -1,6 +1,6 @@
 Imports MySql.Data
 Imports MySql.Data.MySqlClient
-#Region "    TMyEvents"
+#Region "    TMyEvent"
 ''' <summary>
 ''' One scheduled event, as read from information_schema.events. TMyEvents.Refresh fills the
 ''' Friend fields directly, and the properties only expose them.

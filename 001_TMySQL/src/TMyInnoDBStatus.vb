@@ -69,7 +69,7 @@ Public Class TMyInnoDBStatus
         Dim lvBackGroundThread As TRowStatus = TRowStatus.rsNotIn
         Dim lvSemaphores As TRowStatus = TRowStatus.rsNotIn
         Dim lvTransactions As TRowStatus = TRowStatus.rsNotIn
-        Dim lvFIleIO As TRowStatus = TRowStatus.rsNotIn
+        Dim lvFileIO As TRowStatus = TRowStatus.rsNotIn
         Dim lvInsertBufferAndAdaptiveHashIndex As TRowStatus = TRowStatus.rsNotIn
         Dim lvLog As TRowStatus = TRowStatus.rsNotIn
         Dim lvBufferPoolAndMemory As TRowStatus = TRowStatus.rsNotIn
@@ -91,7 +91,7 @@ Public Class TMyInnoDBStatus
                 Increment(lvBackGroundThread)
                 Increment(lvSemaphores)
                 Increment(lvTransactions)
-                Increment(lvFIleIO)
+                Increment(lvFileIO)
                 Increment(lvInsertBufferAndAdaptiveHashIndex)
                 Increment(lvLog)
                 Increment(lvBufferPoolAndMemory)
@@ -114,7 +114,7 @@ Public Class TMyInnoDBStatus
                 _Transactions.Add(_RawResult(i - 1))
             End If
             If _RawResult(i) = "FILE I/O" Then
-                lvFIleIO = TRowStatus.rsIn1
+                lvFileIO = TRowStatus.rsIn1
                 _FileIO.Add(_RawResult(i - 1))
             End If
             If _RawResult(i) = "INSERT BUFFER AND ADAPTIVE HASH INDEX" Then
@@ -144,7 +144,7 @@ Public Class TMyInnoDBStatus
             If lvTransactions = TRowStatus.rsIn1 OrElse lvTransactions = TRowStatus.rsIn2 Then
                 _Transactions.Add(_RawResult(i))
             End If
-            If lvFIleIO = TRowStatus.rsIn1 OrElse lvFIleIO = TRowStatus.rsIn2 Then
+            If lvFileIO = TRowStatus.rsIn1 OrElse lvFileIO = TRowStatus.rsIn2 Then
                 _FileIO.Add(_RawResult(i))
             End If
             If lvInsertBufferAndAdaptiveHashIndex = TRowStatus.rsIn1 OrElse lvInsertBufferAndAdaptiveHashIndex = TRowStatus.rsIn2 Then

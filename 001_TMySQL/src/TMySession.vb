@@ -168,13 +168,12 @@ Public Class TMySession
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub Open()
-        Dim ex As System.Exception
         Try
             ' The string is assigned just before opening, so changes to host, user, password,
             ' database or port since the last open take effect here.
             _conn.ConnectionString = ConnectionString
             _conn.Open()
-        Catch ex
+        Catch ex As Exception
             ' Any failure, such as an unknown host or a rejected login, is rethrown as
             ' EMySQLSessionException with the original exception as inner exception.
             Throw New EMySQLSessionException(ex.Message, ex)
@@ -185,10 +184,9 @@ Public Class TMySession
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub Close()
-        Dim ex As System.Exception
         Try
             _conn.Close()
-        Catch ex
+        Catch ex As Exception
             ' Errors from closing are wrapped the same way as errors from opening.
             Throw New EMySQLSessionException(ex.Message, ex)
         End Try
